@@ -22,6 +22,12 @@ Public NotInheritable Class modMD5
     ''' </summary>
     Private Shared m_l2power(30) As Object
 
+    ' Asc packs a character above 127 through the ANSI code page, which .NET knows only once
+    ' this provider is registered.
+    Shared Sub New()
+        System.Text.Encoding.RegisterProvider(System.Text.CodePagesEncodingProvider.Instance)
+    End Sub
+
     ' These are the bitwise manipulation routines.
 
     Private Shared Function lshift(ByRef lvalue As Object, ByRef ishiftbits As Object) As Object
