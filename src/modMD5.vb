@@ -97,7 +97,7 @@ Public NotInheritable Class modMD5
     Private Shared Function rotateleft(ByRef lvalue As Object, ByRef ishiftbits As Object) As Object
         ' Valid only for ishiftbits 1 to 31; a count of 0 would ask rshift for 32 bits and raise
         ' error 6. The rounds use counts 4 to 23.
-        rotateleft = (lshift(lvalue, ishiftbits) Or rshift(lvalue, (32 - ishiftbits)))
+        rotateleft = (lshift(lvalue, ishiftbits) Or rshift(lvalue, (bits_to_a_word - ishiftbits)))
     End Function ' rotateleft
 
 
