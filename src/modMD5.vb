@@ -55,9 +55,9 @@ Public NotInheritable Class modMD5
         ' multiplying and put back with Or, so the multiply never exceeds Int32. Example:
         ' lshift(&H81, 8) takes the other branch and gives &H81 * 256 = &H8100.
         If (lvalue And m_l2power(31 - ishiftbits)) Then
-            lshift = (CInt(lvalue And m_lonbits(31 - (ishiftbits + 1))) * CInt(m_l2power(ishiftbits))) Or &H80000000
+            lshift = ((lvalue And m_lonbits(31 - (ishiftbits + 1))) * m_l2power(ishiftbits)) Or &H80000000
         Else
-            lshift = (CInt(lvalue And m_lonbits(31 - ishiftbits)) * CInt(m_l2power(ishiftbits)))
+            lshift = ((lvalue And m_lonbits(31 - ishiftbits)) * m_l2power(ishiftbits))
         End If
         Return lshift
     End Function ' lshift
@@ -115,7 +115,7 @@ Public NotInheritable Class modMD5
         ly8 = ly And &H80000000
         lx4 = lx And &H40000000
         ly4 = ly And &H40000000
-        lresult = CInt(lx And &H3FFFFFFF) + CInt(ly And &H3FFFFFFF)
+        lresult = (lx And &H3FFFFFFF) + (ly And &H3FFFFFFF)
 
         ' Example: &H7FFFFFFF plus 1 sums the low parts to &H40000000. Only lx4 is set and bit 30
         ' of the sum is set, so the Xor with &HC0000000 gives &H80000000.
