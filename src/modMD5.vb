@@ -429,8 +429,7 @@ Public NotInheritable Class modMD5
 
 
         ' Words are printed in order a, b, c, d.
-        md5_PPC = LCase(wordtohex(a) & wordtohex(b) & wordtohex(c) & wordtohex(d))
-        md5_PPC = UCase(md5_PPC)
+        md5_PPC = UCase(wordtohex(a) & wordtohex(b) & wordtohex(c) & wordtohex(d))
 
     End Function ' md5_ppc
 
@@ -602,8 +601,7 @@ Public NotInheritable Class modMD5
             d = addunsigned(d, dd)
         Next i
 
-        md5_16 = LCase(wordtohex(b) & wordtohex(c))
-        md5_16 = UCase(md5_16)
+        md5_16 = UCase(wordtohex(b) & wordtohex(c))
     End Function ' md5_16
 
 End Class
