@@ -176,7 +176,7 @@ Public NotInheritable Class modMD5
         a = addunsigned(a, b)
     End Sub
 
-    ' Take the string, And convert to words.
+    ' Take the string, and convert to words.
     ' Pad the string here too.
 
     Private Shared Function converttowordarray(ByRef smessage As Object) As Object
@@ -226,7 +226,7 @@ Public NotInheritable Class modMD5
 
         lwordarray(lwordcount) = lwordarray(lwordcount) Or lshift(&H80S, lbyteposition)
 
-        ' Append bit length of message (in bits, Not bytes).
+        ' Append bit length of message (in bits, not bytes).
 
         lwordarray(lnumberofwords - 2) = lshift(lmessagelength, 3)
 
